@@ -122,8 +122,12 @@ Public Class Battery
     End Property
 #End Region '============================================================================================
 
+    ''' <summary>
+    ''' Puts a full battery at its home position.
+    ''' </summary>
     Public Sub Initialize(ByVal DefaultPosition As Point)
         Position = DefaultPosition              '定位置設定
+        Me._Locate = Position : MoveValue = Size.Empty : Power = FullChargeMeter
         Status = StatusNo.Ok                '初期状態設定
     End Sub
 
@@ -136,14 +140,16 @@ Public Class Battery
                 If Locate.Y < FormMain.picScreen.Height Then
                     MoveValue += New Size(0, 1)
                 Else
-                    Status = StatusNo.Ready '途中で止めてみる
+                    ' A new battery enters from the left edge, level with the home position.
+                    Me._Locate = New Point(-GrpPage.Bmp.Width, Position.Y) : MoveValue = New Size(4, 0)
+                    Status = StatusNo.Ready
                 End If
-            ' Ready: it keeps moving by the last MoveValue and returns to Ok once X reaches the
-            ' home position.
+            ' Ready: the new battery slides right and, once X reaches the home position, stands
+            ' there full and turns Ok.
             Case StatusNo.Ready
                 Me._Locate += MoveValue
                 If Locate.X >= Position.X Then
-                    Status = StatusNo.Ok
+                    Initialize(Position)
                 End If
         End Select
     End Sub

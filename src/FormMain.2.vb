@@ -1001,6 +1001,69 @@ Public Class FormMain
         myMHT.Draw(Grp)
     End Sub
 
+    ''' <summary>
+    ''' Adds every page that the screens print. The defaults come first, since a page is cloned as
+    ''' it is added and Clone needs Text, Font and Format.
+    ''' </summary>
+    Private Sub PmlSetup()
+        Page.DefaultParameter.defText = "" : Page.DefaultParameter.defFont = Me.Font
+        Page.DefaultParameter.defForeColor = Color.White : Page.DefaultParameter.defFormat = New StringFormat
+        Dim Center As New StringFormat With {.Alignment = StringAlignment.Center}
+        Dim Far As New StringFormat With {.Alignment = StringAlignment.Far}
+        Dim Solid = Sub(Key As String, Text As String, Size As Single, Fore As Color, Format As StringFormat, X As Integer, Y As Integer)
+                        myPML.Add(Key, New Page.SolidPage With {.Text = Text, .Font = New Font(Me.Font.FontFamily, Size, FontStyle.Bold), .ForeColor = Fore, .Format = Format, .Locate = New Point(X, Y)})
+                    End Sub
+        With picScreen.ClientSize
+            'タイトルバー
+            Solid("TitleBar", String.Join(Of Char)(vbCrLf, Me.Text), 11, Color.White, Center, picTitleBar.ClientSize.Width \ 2, 28)
+            'タイトル
+            Solid("Title", "花粉前線", 54, Color.White, Center, .Width \ 2, 30)
+            Solid("Brand", "(有)鼻腔防衛網元組合 謹製", 10, Color.Silver, Center, .Width \ 2, 10)
+            Solid("SubTitle1", "～ Magic Hand Technique ～", 10, Color.LightSkyBlue, Center, 0, 0)
+            Solid("SubTitle2", "花粉を網で捕まえて発電し、鼻を守り抜け！", 8, Color.Maroon, Center, .Width \ 2, 156)
+            Solid("Ranking", "▼ エース組合員 ▼", 12, Color.Gold, Center, .Width \ 2, 184)
+            Solid("Operation1", "【操作】" & vbCrLf & _
+                                "  左クリック ……… ゲーム開始" & vbCrLf & _
+                                "  右クリック/Esc … 終了" & vbCrLf & _
+                                "  F2 ……………… プレビュー" & vbCrLf & _
+                                "  F3 ……………… ランキング消去" & vbCrLf & _
+                                "【ゲーム中】" & vbCrLf & _
+                                "  左・右ボタン …… 選んだ関節を回す" & vbCrLf & _
+                                "  ホイール ……… 関節を選ぶ" & vbCrLf & _
+                                "  中ボタン ……… 深呼吸（150円）" & vbCrLf & _
+                                "  F1 ……………… 一時停止" & vbCrLf & _
+                                "  Esc ……………… タイトルへ戻る", 10, Color.White, New StringFormat, 200, 330)
+            Solid("Copyright", "Copyright (C) (有)鼻腔防衛網元組合 All rights reserved.", 9, Color.Gray, Center, 380, 616)
+            Solid("Record", "", 12, Color.White, Center, 0, 0)
+            myPML.Add("Name", New Page.ExtentPage With {.Font = New Font(Me.Font.FontFamily, 12, FontStyle.Bold), .Extent = New Rectangle(0, 0, 128, 18), _
+                                                         .Format = New StringFormat(StringFormatFlags.NoWrap) With {.Alignment = StringAlignment.Center, .Trimming = StringTrimming.EllipsisCharacter}})
+            'ゲーム
+            Solid("Start", "ｿﾚｲｯ!!", 48, Color.Yellow, New StringFormat(Center) With {.LineAlignment = StringAlignment.Center}, .Width \ 2, .Height \ 2)
+            Solid("Pollen1", "飛散花粉", 10, Color.White, Far, .Width - 4, 4)
+            Solid("Pollen2", "個", 12, Color.White, Far, .Width - 4, 10)
+            Solid("Pollen3", "", 12, Color.Yellow, Far, .Width - 22, 10)
+            Solid("Score1", "売上金（残り時間）", 10, Color.White, Far, .Width - 4, 62)
+            Solid("Score2", "", 12, Color.Yellow, Far, .Width - 4, 38)
+            Solid("EcoBonus", "", 10, Color.LightGreen, Far, .Width - 4, 116)
+            Solid("PopUp0", "深呼吸 -150円", 12, Color.Red, Far, 0, 0)
+            Solid("PopUp1", "バッテリー交換 -100円", 12, Color.Red, Far, 0, 0)
+            Solid("Fps", "", 9, Color.White, Center, 0, -14)
+            Solid("Mouse", "", 9, Color.DarkGray, New StringFormat, 4, 40)
+            Solid("Status", "", 9, Color.DarkGray, New StringFormat, 4, 54)
+            '結果
+            Solid("Headline", "≪ 鼻腔防衛網 業務報告 ≫", 16, Color.White, Center, .Width \ 2, 60)
+            Solid("Message", "", 12, Color.White, Center, .Width \ 2, 130)
+            Solid("Total", "", 16, Color.White, Center, .Width \ 2, 250)
+            Solid("Details", "", 12, Color.Silver, Center, .Width \ 2, 370)
+            Solid("Operation2", "クリックで次へ" & vbCrLf & "（エース組合員入りなら組合員名を登録してタイトルへ）", 10, Color.Gray, Center, .Width \ 2 + 40, 540)
+            '一時停止・終了・プレビュー
+            Solid("Pause", "一時停止中", 36, Color.White, Center, .Width \ 2, 270)
+            Solid("PauseKey", "F1キーで再開", 12, Color.Silver, Center, .Width \ 2, 330)
+            Solid("Quit", "終了します" & vbCrLf & vbCrLf & "（3秒以内にEscキーで取り消し）", 16, Color.White, Center, .Width \ 2, 270)
+            Solid("Preview", "プレビュー" & vbCrLf & "木・花粉・鼻・網と火花・腕・バッテリー" & vbCrLf & vbCrLf & "F2キーで戻る", 12, Color.White, Center, .Width \ 2, 280)
+        End With
+    End Sub
+
     Private Sub DataLoad()
         Dim FilePath As String = IO.Path.Combine(My.Application.Info.DirectoryPath, FileName)
         If IO.File.Exists(FilePath) = False Then

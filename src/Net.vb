@@ -1,7 +1,7 @@
 Public Class Net
     Public Const Radius As Byte = 16 : Public Const FrameWidth As Byte = 2
     Public myGenerator As Generator
-    Private GrpPage As Pollen.GameCommon.GraphicUnit
+    Private GrpPage As GameCommon.GraphicUnit
     Private _Locate As Point
 #Region "Define Dim. Color"
     Public Sub New()
@@ -12,7 +12,7 @@ Public Class Net
         ' The bitmap side is (16 + 2) * 2 + 1 = 37, an odd size so that there is a single centre
         ' pixel.
         Dim myPictureRadius As Byte = (Me.Radius + Me.FrameWidth) * 2 + 1
-        GrpPage = New Pollen.GameCommon.GraphicUnit(myPictureRadius, myPictureRadius)
+        GrpPage = New GameCommon.GraphicUnit(myPictureRadius, myPictureRadius)
         With GrpPage
             ' Width and height minus 1 keep the outer ellipse's stroke inside the bitmap.
             Dim Rect As Rectangle = New Rectangle(0, 0, .Bmp.Width - 1, .Bmp.Height - 1)

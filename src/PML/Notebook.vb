@@ -11,7 +11,7 @@ Namespace PML
   ''' The getter returns Nothing for an unknown key. The setter overwrites or adds, and it stores
   ''' the object itself rather than a clone.
   ''' </summary>
-  Default Public Property Pages(ByVal Key As String) As Object
+  Default Public Property Item(ByVal Key As String) As Object
    Get
     Return _Pages.Item(Key)
    End Get
