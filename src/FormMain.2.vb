@@ -1060,7 +1060,7 @@ Public Class FormMain
             Solid("Pause", "一時停止中", 36, Color.White, Center, .Width \ 2, 270)
             Solid("PauseKey", "F1キーで再開", 12, Color.Silver, Center, .Width \ 2, 330)
             Solid("Quit", "終了します" & vbCrLf & vbCrLf & "（3秒以内にEscキーで取り消し）", 16, Color.White, Center, .Width \ 2, 270)
-            Solid("Preview", "プレビュー" & vbCrLf & "木・花粉・鼻・網と火花・腕・バッテリー" & vbCrLf & vbCrLf & "F2キーで戻る", 12, Color.White, Center, .Width \ 2, 280)
+            Solid("Preview", "プレビュー" & vbCrLf & "木・花粉・鼻・網と火花・腕・バッテリー" & vbCrLf & vbCrLf & "F2キーで戻る", 12, Color.White, Center, .Width \ 2, 420)
         End With
     End Sub
 
