@@ -3,7 +3,7 @@ Imports Pollen.PML
 Imports Pollen.GameCommon
 Imports System.Drawing.Drawing2D
 
-Public Class FormMain
+Partial Public Class FormMain
     Public Const FrameRate As Byte = 30 'FPS
 
     ''' <summary>
