@@ -197,10 +197,19 @@ Public Class Jobs
                  NewGame()
                  Key(Keys.Escape)
                  Assert.Equal("Title", Status())
-                 Later(300, Sub() Key(Keys.Escape))
+                 Dim Closing As String = ""
+                 Later(300, Sub()
+                                Closing = Status()
+                                Key(Keys.Escape)
+                            End Sub)
                  Key(Keys.Escape)
+                 Assert.Equal("Quit", Closing)
                  Assert.True(F.Visible)
                  Assert.Equal("Title", Status())
+                 Later(300, Sub() Key(Keys.Escape))
+                 Key(Keys.Q Or Keys.Control)
+                 Assert.False(Field("SavePermission"))
+                 SetField("SavePermission", True)
              End Sub)
     End Sub
 
