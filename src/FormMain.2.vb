@@ -186,6 +186,8 @@ Partial Public Class FormMain
 
     'Form1_KeyUp
     Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+        ' While the window is closing, only Esc is taken (it cancels the close).
+        If Status = StatusNo.Quit AndAlso e.KeyCode <> Keys.Escape Then Exit Sub
         Select Case e.KeyCode
             Case Keys.Escape    'Pause
                 Select Case Status

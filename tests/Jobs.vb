@@ -206,8 +206,11 @@ Public Class Jobs
                  Assert.Equal("Quit", Closing)
                  Assert.True(F.Visible)
                  Assert.Equal("Title", Status())
-                 Later(300, Sub() Key(Keys.Escape))
+                 ' Ctrl let go during the close wait must not close the window a second time.
+                 Later(200, Sub() Key(Keys.ControlKey))
+                 Later(400, Sub() Key(Keys.Escape))
                  Key(Keys.Q Or Keys.Control)
+                 Assert.True(F.Visible)
                  Assert.False(Field("SavePermission"))
                  SetField("SavePermission", True)
              End Sub)
