@@ -295,7 +295,6 @@ Partial Public Class FormMain
         End With
         Clipboard.SetImage(ShotBmp)
         ShotGrp.Dispose()
-        ShotBmp.Dispose()
     End Sub
 
     Private Sub tsmSShotMainGrp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmSShotMainScreen.Click

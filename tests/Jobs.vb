@@ -217,16 +217,50 @@ Public Class Jobs
     End Sub
 
     <Fact>
-    Public Sub Job11_DebugMode_ShowsTheDebugHud()
+    Public Sub Job11_DebugMode_ShowsTheDebugHudCopiesTheFormAndScrollLockStopsTheArmShakingTrees()
         OnUi(Sub()
                  SystemParameter.DebagMode = True
                  Try
-                     NewGame()
+                     Dim Arm As MHT = NewGame()
                      WithFrames(Sub(Frame) If Frame = 3 Then SetStatus("Title"),
                                 Sub() CallForm("GameMain"))
                      Assert.Equal("Play", Page("Status").Text)
                      Assert.Matches("^\(.*\)\[.*\]$", Page("Mouse").Text)
                      Assert.EndsWith("ms)", Page("Fps").Text)
+                     CallForm("tsmSShotForm_Click", Part("tsmSShotForm"), EventArgs.Empty)
+                     ' Pasted by another program as the form's picture (DoEvents first sends the clipboard claim).
+                     Application.DoEvents()
+                     Dim Paste As Process = Process.Start(New ProcessStartInfo("xclip", "-selection clipboard -t BITMAP -o") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+                     Dim Pasted As New IO.MemoryStream, Reading As Threading.Tasks.Task = Paste.StandardOutput.BaseStream.CopyToAsync(Pasted)
+                     Do Until Reading.Wait(10)
+                         Application.DoEvents()
+                     Loop
+                     Pasted.Position = 0
+                     Assert.Equal(Main().Size, DirectCast(New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(Pasted), Bitmap).Size)
+                     ' The pollen that the arm, moved with the net on a tree, shakes out of the trees.
+                     Dim Trees As Tree() = Field("myTree")
+                     Dim Shaken = Function() As Integer
+                                      For Each Tree As Tree In Trees
+                                          Tree.Tremor = False
+                                      Next
+                                      Trees(0).Locate = Arm.myNet.Locate
+                                      Dim Before As Integer = Floating.Count
+                                      CallForm("Hit_Tree", True, False)
+                                      Return Floating.Count - Before
+                                  End Function
+                     Dim Inside As Point = DirectCast(Part("picScreen"), PictureBox).PointToScreen(New Point(500, 120))
+                     Dim ScrollLock = Sub()
+                                          Process.Start("xdotool", String.Format("mousemove {0} {1} key Scroll_Lock", Inside.X, Inside.Y)).WaitForExit()
+                                          Dim Wait As Stopwatch = Stopwatch.StartNew
+                                          Do While Wait.ElapsedMilliseconds < 500
+                                              Application.DoEvents()
+                                          Loop
+                                      End Sub
+                     Assert.True(Shaken() > 0)
+                     ScrollLock()
+                     Assert.Equal(0, Shaken())
+                     ScrollLock()
+                     Assert.True(Shaken() > 0)
                  Finally
                      SystemParameter.DebagMode = False
                  End Try
