@@ -351,6 +351,9 @@ Partial Public Class FormMain
             Call PlayInit()
             Call GameMain()
             Call Result()
+            ' A close during the game ends the program here: the game loop's DoEvents took the message
+            ' that was to end the message loop.
+            If Me.IsDisposed Then End
         End If
     End Sub
 

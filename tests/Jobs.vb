@@ -213,6 +213,16 @@ Public Class Jobs
                  Assert.True(F.Visible)
                  Assert.False(Field("SavePermission"))
                  SetField("SavePermission", True)
+                 ' Ctrl+Q during a game ends the program itself, started on its own (its window opens over this one).
+                 Dim Inside As Point = DirectCast(Part("picScreen"), PictureBox).PointToScreen(New Point(320, 320))
+                 Dim Program As Process = Process.Start("mono", IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Pollen.exe"))
+                 Try
+                     Threading.Thread.Sleep(5000)
+                     Process.Start("xdotool", String.Format("mousemove {0} {1} click 1 sleep 3 keydown ctrl sleep 0.2 keydown q sleep 0.2 keyup q sleep 0.2 keyup ctrl", Inside.X, Inside.Y)).WaitForExit()
+                     Assert.True(Program.WaitForExit(8000))
+                 Finally
+                     If Not Program.HasExited Then Program.Kill()
+                 End Try
              End Sub)
     End Sub
 
