@@ -103,16 +103,21 @@ Public Class Arm
                 ' The active joint swaps its colours and gets three glow rings at alpha 32, 64 and
                 ' 96 with radii 16, 12 and 8.
                 GameCommon.MathEx.Swap(FillColor, LineColor)
-                .FillEllipse(New SolidBrush(Color.FromArgb(32, FillColor)), GameCommon.GraphicMethodEx.convCircle(Anchor, 16))
-                .FillEllipse(New SolidBrush(Color.FromArgb(64, FillColor)), GameCommon.GraphicMethodEx.convCircle(Anchor, 12))
-                .FillEllipse(New SolidBrush(Color.FromArgb(96, FillColor)), GameCommon.GraphicMethodEx.convCircle(Anchor, 8))
+                Using Glow1 As New SolidBrush(Color.FromArgb(32, FillColor)), Glow2 As New SolidBrush(Color.FromArgb(64, FillColor)), Glow3 As New SolidBrush(Color.FromArgb(96, FillColor))
+                    .FillEllipse(Glow1, GameCommon.GraphicMethodEx.convCircle(Anchor, 16))
+                    .FillEllipse(Glow2, GameCommon.GraphicMethodEx.convCircle(Anchor, 12))
+                    .FillEllipse(Glow3, GameCommon.GraphicMethodEx.convCircle(Anchor, 8))
+                End Using
             End If
-            .FillEllipse(New SolidBrush(FillColor), GameCommon.GraphicMethodEx.convCircle(Anchor, 6))
-            .DrawEllipse(New Pen(LineColor), GameCommon.GraphicMethodEx.convCircle(Anchor, 6))
+            Using HubBrush As New SolidBrush(FillColor), HubPen As New Pen(LineColor)
+                .FillEllipse(HubBrush, GameCommon.GraphicMethodEx.convCircle(Anchor, 6))
+                .DrawEllipse(HubPen, GameCommon.GraphicMethodEx.convCircle(Anchor, 6))
+            End Using
             ' These two short white arcs are a highlight on the hub.
             .DrawArc(Pens.White, GameCommon.GraphicMethodEx.convCircle(Anchor, 4), 180, 5)
             .DrawArc(Pens.White, GameCommon.GraphicMethodEx.convCircle(Anchor, 4), 200, 70)
         End With
+        ArmPath.Dispose()
     End Sub
 #End Region
 End Class

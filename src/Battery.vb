@@ -213,6 +213,7 @@ Public Class Battery
             ' ResetTransform clears every transform on Grp, including any the caller had set.
             .ResetTransform()
         End With
+        For Each GaugePath As Drawing2D.GraphicsPath In myPath : GaugePath.Dispose() : Next
     End Sub
 
     ''' <summary>

@@ -376,13 +376,17 @@ Partial Public Class FormMain
                 ' pixel, so smaller, brighter circles paint over the centre of the darker ones.
                 For I As Integer = Divisions To 0 Step -1
                     Dim MidColor As Color = Color.FromArgb(BColor.R - (step_rgb(0) * I), BColor.G - (step_rgb(1) * I), BColor.B - (step_rgb(2) * I))
-                    .FillEllipse(New SolidBrush(MidColor), rectArea)
-                    .DrawEllipse(New Pen(MidColor), rectArea)
+                    Using RingBrush As New SolidBrush(MidColor), RingPen As New Pen(MidColor)
+                        .FillEllipse(RingBrush, rectArea)
+                        .DrawEllipse(RingPen, rectArea)
+                    End Using
                     rectArea.Inflate(-1.0!, -1.0!)
                 Next
                 ' The dashed circle sits one pixel inside the last ring and marks the inner edge
                 ' of the gradient.
-                .DrawEllipse(New Pen(Color.Khaki) With {.DashPattern = {8.0!, 4.0!}}, rectArea)
+                Using DashPen As New Pen(Color.Khaki) With {.DashPattern = {8.0!, 4.0!}}
+                    .DrawEllipse(DashPen, rectArea)
+                End Using
                 .SmoothingMode = SmoothingMode.Default
             End With
         End With
@@ -624,7 +628,7 @@ Partial Public Class FormMain
                         ' GameClear is tested first, so emptying the field on the same frame the
                         ' money runs out still counts as a clear.
                         Status = StatusNo.GameClear
-                    ElseIf Price = 0 Then
+                    ElseIf Price <= 0 Then
                         Status = StatusNo.GameOver1
                     ElseIf 500 < myPollen.Count Then
                         Status = StatusNo.GameOver2

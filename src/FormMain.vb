@@ -169,7 +169,7 @@ End Class
 Public Class SoundMIDI
 
     Private Const MMSYSERR_NOERROR As Integer = 0 'MMSYSTEM関数の戻り値
-    Private hMidiOut As Integer                 'MIDI出力用ハンドル
+    Private hMidiOut As IntPtr                  'MIDI出力用ハンドル
 
     Private Sheet As New Queue(Of NoteParameter)
 
@@ -181,18 +181,18 @@ Public Class SoundMIDI
     End Structure
 
     Public Declare Auto Function midiOutShortMsg Lib "winmm.dll" _
-        (ByVal hMidiOut As Integer, ByVal dwMsg As UInteger) As UInteger
+        (ByVal hMidiOut As IntPtr, ByVal dwMsg As UInteger) As UInteger
 
     Public Declare Auto Function midiOutGetNumDevs Lib "winmm.dll" () As Integer
     Public Declare Auto Function midiOutOpen Lib "winmm.dll" _
-            (ByRef hmo As UInteger, ByVal iDeviceIO As Integer, _
+            (ByRef hmo As IntPtr, ByVal iDeviceIO As Integer, _
              ByVal dwCallback As Integer, ByVal dwCallbackInstance As Integer, _
              ByVal dwFlags As Integer) As UInteger
     Public Declare Auto Function midiOutReset Lib "winmm.dll" _
-        (ByVal hMidiOut As Integer) As Integer
+        (ByVal hMidiOut As IntPtr) As Integer
 
     Public Declare Auto Function midiOutClose Lib "winmm.dll" _
-            (ByVal hMidiOut As UInteger) As Integer
+            (ByVal hMidiOut As IntPtr) As Integer
 
 #End Region
 
@@ -300,7 +300,7 @@ Public Class SoundMIDI
 
         ' The reset silences held notes before the handle is closed.
         DEX = CUInt(midiOutReset(hMidiOut))
-        DEX = CUInt(midiOutClose(CUInt(hMidiOut)))
+        DEX = CUInt(midiOutClose(hMidiOut))
 
     End Sub
 

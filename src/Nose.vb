@@ -231,7 +231,9 @@ Public Class Nose
             If Me.BreathStatus = BreathStatusNo.Deep Then
                 ' The ring shrinks from Radius + 30 to Radius as DeepBreathCounter counts down.
                 Dim myOuterEdge As Rectangle = GameCommon.GraphicMethodEx.convCircle(Me.Locate, Nose.Radius + Me.DeepBreathCounter, 1)
-                .DrawEllipse(New Pen(Color.LightSkyBlue, 3), myOuterEdge)      '分離縁
+                Using EdgePen As New Pen(Color.LightSkyBlue, 3)
+                    .DrawEllipse(EdgePen, myOuterEdge)      '分離縁
+                End Using
                 .DrawEllipse(Pens.SkyBlue, myOuterEdge)            '分離縁
             End If
 
@@ -285,6 +287,7 @@ Public Class Nose
             .DrawEllipse(Pens.BlanchedAlmond, OuterEdge)
             .DrawEllipse(Pens.Bisque, SepPart1)
             .DrawEllipse(Pens.Bisque, SepPart2)
+            SepPath.Dispose()
 
             For i As Byte = 0 To 2
                 ' Three 15 px lights, 17 px apart, starting 25 px left of centre and 32 px below
@@ -306,8 +309,10 @@ Public Class Nose
                 Else
                     LEDShadowColor = Color.Black
                 End If
-                .FillRectangle(New SolidBrush(LEDShadowColor), myLED)
-                .DrawRectangle(New Pen(LEDColor), myLED)
+                Using LEDBrush As New SolidBrush(LEDShadowColor), LEDPen As New Pen(LEDColor)
+                    .FillRectangle(LEDBrush, myLED)
+                    .DrawRectangle(LEDPen, myLED)
+                End Using
             Next
 
             'デバッグ表示

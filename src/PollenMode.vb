@@ -23,6 +23,7 @@ Public Class Pollen
    Next
    Dim hBrush As New System.Drawing.Drawing2D.HatchBrush(Drawing2D.HatchStyle.Divot, Color.Goldenrod, Color.Gold)
    .FillPolygon(hBrush, myPoints)
+   hBrush.Dispose()
    .DrawPolygon(Pens.DarkOrange, myPoints)
   End With
  End Sub

@@ -65,8 +65,10 @@ Public Class ShockWave
   Dim myRectangle As Rectangle
   With Grp
    myRectangle = GraphicMethodEx.convCircle(Locate, _Range, 1)
-   .DrawEllipse(New Pen(Color.LightSkyBlue, 5), myRectangle)
-   .DrawEllipse(New Pen(Color.SkyBlue, 3), myRectangle)
+   Using OuterPen As New Pen(Color.LightSkyBlue, 5), InnerPen As New Pen(Color.SkyBlue, 3)
+    .DrawEllipse(OuterPen, myRectangle)
+    .DrawEllipse(InnerPen, myRectangle)
+   End Using
    .DrawEllipse(Pens.DeepSkyBlue, myRectangle)
   End With
  End Sub

@@ -83,14 +83,16 @@ Public Class Jobs
         OnUi(Sub()
                  SetRows(0, 0, 0, 0, 0)
                  For Each Ending As String In {"GameClear", "GameOver1", "GameOver2", "GameOver3"}
-                     NewGame()
+                     Dim Arm As MHT = NewGame()
                      Select Case Ending
                          Case "GameClear" : Floating.Clear()
-                         Case "GameOver1" : SetField("Price", 1)
+                         ' A battery set with 50 yen left takes the money past zero.
+                         Case "GameOver1" : SetField("Price", 50) : Arm.ActiveArm = -1
                          Case "GameOver2" : Floating.AddRange(Enumerable.Range(0, 501).Select(Function(I) New PollenFloat(Point.Empty)))
                          Case "GameOver3" : DirectCast(Field("myNose"), Nose).Stress = 4
                      End Select
-                     CallForm("GameMain")
+                     WithFrames(Sub(Frame) If Frame > 30 Then SetStatus("Title"),
+                                Sub() CallForm("GameMain"))
                      Assert.Equal(Ending, Status())
                      Dim Takings As Integer = Field("Price")
                      CallForm("Result")

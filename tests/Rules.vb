@@ -20,6 +20,17 @@ Public Class Rules
             Assert.True(G.Transform.IsIdentity)
             Assert.Equal(Text.TextRenderingHint.SystemDefault, G.TextRenderingHint)
         End Using
+        ' An outline page's text is as tall as the same font printed solid.
+        Book.Add("Outline", New PML.Page.OutlinePage With {.Text = "■", .Font = New Font(FontFamily.GenericSansSerif, 20), .ForeColor = Color.Blue, .SubColor = Color.Blue, .Locate = New Point(10, 10)})
+        Dim Height = Function(Key As String, Colour As Color) As Integer
+                         Using Bmp As New Bitmap(100, 100), G As Graphics = Graphics.FromImage(Bmp)
+                             Book.Run(G, "PRINT=" & Key)
+                             Dim Rows = Enumerable.Range(0, 100).Where(Function(Y) Shows(Bmp, New Rectangle(0, Y, 100, 1), Colour))
+                             Return Rows.Max - Rows.Min
+                         End Using
+                     End Function
+        Dim Solid As Integer = Height("Mark", Color.Red)
+        Assert.InRange(Height("Outline", Color.Blue), Solid - 2, Solid + 2)
     End Sub
 
     <Fact>

@@ -89,6 +89,7 @@ Namespace PML
           .Format = Page.DefaultParameter.defFormat.Clone
          End With
          myEngin.DrawSolid(Target, mySolidPage)
+         mySolidPage.Font.Dispose() : mySolidPage.Format.Dispose()
         End If
        Next
 
@@ -151,7 +152,9 @@ Namespace PML
  Public Class DrawEngin
   Public Sub DrawSolid(ByVal Grp As Graphics, ByVal PageItem As Page.SolidPage)
    With PageItem
-    Grp.DrawString(.Text, .Font, New SolidBrush(.ForeColor), .Locate.X, .Locate.Y, .Format)
+    Using myBrush As New SolidBrush(.ForeColor)
+     Grp.DrawString(.Text, .Font, myBrush, .Locate.X, .Locate.Y, .Format)
+    End Using
    End With
   End Sub
 
@@ -159,21 +162,25 @@ Namespace PML
    With PageItem
     Dim myBrush As New System.Drawing.Drawing2D.LinearGradientBrush(.StartPoint, .EndPoint, .ForeColor, .SubColor)
     Grp.DrawString(.Text, .Font, myBrush, .Locate.X, .Locate.Y, .Format)
+    myBrush.Dispose()
    End With
   End Sub
 
   Public Sub DrawOutline(ByVal Grp As Graphics, ByVal PageItem As Page.OutlinePage)
    With PageItem
-    Dim myPath As New System.Drawing.Drawing2D.GraphicsPath
-    myPath.AddString(.Text, .Font.FontFamily, .Font.Style, .Font.Size, .Locate, .Format)
-    Grp.FillPath(New SolidBrush(.ForeColor), myPath)
-    Grp.DrawPath(New Pen(.SubColor, .Width), myPath)
+    Using myPath As New System.Drawing.Drawing2D.GraphicsPath, myBrush As New SolidBrush(.ForeColor), myPen As New Pen(.SubColor, .Width)
+     myPath.AddString(.Text, .Font.FontFamily, .Font.Style, Grp.DpiY * .Font.SizeInPoints / 72, .Locate, .Format)
+     Grp.FillPath(myBrush, myPath)
+     Grp.DrawPath(myPen, myPath)
+    End Using
    End With
   End Sub
 
   Public Sub DrawExtent(ByVal Grp As Graphics, ByVal PageItem As Page.ExtentPage)
    With PageItem
-    Grp.DrawString(.Text, .Font, New SolidBrush(.ForeColor), .Extent, .Format)
+    Using myBrush As New SolidBrush(.ForeColor)
+     Grp.DrawString(.Text, .Font, myBrush, .Extent, .Format)
+    End Using
    End With
   End Sub
  End Class
