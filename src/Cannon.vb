@@ -12,8 +12,8 @@ Public Class Cannon
 #End Region
 #Region " 構成員 "
     Public Sub New()
-        myPollen(CByte(Cannon.Side.Left)) = New Pollen
-        myPollen(CByte(Cannon.Side.Right)) = New Pollen
+        myPollen(Side.Left) = New Pollen
+        myPollen(Side.Right) = New Pollen
     End Sub
     Public Sub Initialize()
         Me._Enabled = False
@@ -26,8 +26,8 @@ Public Class Cannon
             Me._Locate = value
             ' Offsets are relative: Draw translates to _Locate and then scales, so the ±10 spread
             ' grows with Magnification.
-            myPollen(CByte(Cannon.Side.Left)).Locate = New Point(-10, 0)
-            myPollen(CByte(Cannon.Side.Right)).Locate = New Point(10, 0)
+            myPollen(Side.Left).Locate = New Point(-10, 0)
+            myPollen(Side.Right).Locate = New Point(10, 0)
         End Set
     End Property
 #End Region '============================================================================================
@@ -65,8 +65,8 @@ Public Class Cannon
             .TranslateTransform(Me._Locate.X, Me._Locate.Y)
             ' The scale is applied after the translate, so the pollen grow about the nose centre.
             .ScaleTransform(Me.Magnification, Me.Magnification)
-            myPollen(CByte(Cannon.Side.Left)).Draw(Grp)
-            myPollen(CByte(Cannon.Side.Right)).Draw(Grp)
+            myPollen(Side.Left).Draw(Grp)
+            myPollen(Side.Right).Draw(Grp)
 
             ' ResetTransform also clears any transform the caller had set.
             .ResetTransform()

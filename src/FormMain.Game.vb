@@ -940,7 +940,7 @@ Partial Public Class FormMain
             Grp.FillRectangle(Brushes.Gold, 155, 157, 328, 11)
             Grp.DrawRectangle(Pens.Yellow, 155, 157, 328, 11)
             .Run(Grp, "PRINT=Brand, Ranking, Operation1, Copyright, SubTitle2: TRANSLATE=" & _
-                      grpScreen.Center.Width.ToString & "," & 114.ToString & ": SCALE=2: PRINT=SubTitle1: RESET:")
+                      grpScreen.Center.Width.ToString & ",114: SCALE=2: PRINT=SubTitle1: RESET:")
             'ランキング
             For I As Integer = 0 To Ranking.Count - 1
                 With .Item("Record")

@@ -21,7 +21,7 @@ Public Class FrameRateController
             Case Is > 1000
                 Value = 1000
         End Select
-        _Theory1FrameTime = CLng(1000 \ Value)
+        _Theory1FrameTime = 1000 \ Value
         FrameCount = 0
     End Sub
     Public Sub Start()

@@ -272,12 +272,11 @@ Public Class SoundMIDI
     Public Sub Midi_On(ByVal Volume As Integer, ByVal Note As DoReMi_O3)
 
         Dim msg As UInteger
-        Dim DEX As UInteger
 
         ' Builds a note-on for channel 1: status 0x90 in the low byte, note in the next, velocity
         ' in the third. Velocity 127 and note 60 give &H7F3C90.
         msg = CUInt(Volume * 65536 + Note * 256 + &H90)
-        DEX = midiOutShortMsg(hMidiOut, msg)
+        midiOutShortMsg(hMidiOut, msg)
 
         'チャンネル番号 メッセージの中の単位には16進数が必要
         'A 10 B 11 C 12 D 13 E 14 F 15
@@ -287,20 +286,17 @@ Public Class SoundMIDI
     Public Sub Midi_Off(ByVal Volume As Integer, ByVal Note As DoReMi_O3)
 
         Dim msg As UInteger
-        Dim DEX As UInteger
 
         ' Same layout as Midi_On, with status 0x80 for note-off.
         msg = CUInt(Volume * 65536 + Note * 256 + &H80)
-        DEX = midiOutShortMsg(hMidiOut, msg)
+        midiOutShortMsg(hMidiOut, msg)
 
     End Sub
 
     Public Sub Midi_End()
-        Dim DEX As UInteger
-
         ' The reset silences held notes before the handle is closed.
-        DEX = CUInt(midiOutReset(hMidiOut))
-        DEX = CUInt(midiOutClose(hMidiOut))
+        midiOutReset(hMidiOut)
+        midiOutClose(hMidiOut)
 
     End Sub
 

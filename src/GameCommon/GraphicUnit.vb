@@ -13,7 +13,7 @@ Partial Public Class GraphicUnit
         ' The new bitmap becomes the PictureBox's image, so drawing on Grp changes what the box
         ' shows.
         Me.MakeBitmap(objPic.ClientSize.Width, objPic.ClientSize.Height)
-        objPic.Image = CType(Bmp, Image)
+        objPic.Image = Bmp
     End Sub
     ''' <summary>Make Bitmap and Graphic from Size.</summary>
     Public Sub New(ByVal BmpSize As Size)
