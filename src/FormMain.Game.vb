@@ -454,7 +454,7 @@ Partial Public Class FormMain
         ' the first switch. Wind starts at 1 and only counts down in Start3 and Play, so that
         ' switch comes once the intro reaches Start3.
         Dim WindNext As WindStatusNo = CType(4, WindStatusNo), Wind As Integer = 1
-        myFRC = New FrameRateController(30)
+        myFRC = New FrameRateController(FrameRate)
         myRipple = New RippleBar(0, myFRC.GetTheory1FrameTime, 30L) With {.Locate = New Point(0, -31)}
         myFRC.Start()
         Do While (Status = StatusNo.Start1) OrElse (Status = StatusNo.Start2) OrElse (Status = StatusNo.Start3) OrElse (Status = StatusNo.Play)
@@ -492,7 +492,7 @@ Partial Public Class FormMain
                     .BreathStatus = Nose.BreathStatusNo.Compulsion
                 ElseIf Mouse.CenterButton AndAlso (.BreathStatus <> Nose.BreathStatusNo.Deep AndAlso Not myNose.Sneezing) Then
                     .BreathStatus = Nose.BreathStatusNo.Deep
-                    Price -= 150
+                    Price -= Nose.DeepBreahtPrice
                     PopUpCounter(0) = PopUpTime
                 End If
             End With
@@ -572,13 +572,13 @@ Partial Public Class FormMain
                         .ActiveArm = (-1 * .ActiveArm) - 1
                         myBuzzer.SetSheet(Buzzer.PatternIndex.BatterySet)
                         ' Putting a battery back costs 100 and starts popup 1.
-                        Price -= 100
+                        Price -= Battery.UnitPrice
                         PopUpCounter(1) = PopUpTime
                     End If
                     .myBattery.Behavior()
                     ' Price drops 1 per playing frame, so the starting 5980 lasts about 199
                     ' seconds at 30 fps if nothing else is spent.
-                    Price -= 1
+                    Price -= MHT.LeasePrice
                     ' Above 1000, a low alarm sounds at each whole thousand. From 1000 down to
                     ' 501, a high alarm sounds at each hundred. At 500 or less, the high alarm
                     ' restarts whenever the buzzer goes idle.
@@ -632,7 +632,7 @@ Partial Public Class FormMain
                         Status = StatusNo.GameOver1
                     ElseIf 500 < myPollen.Count Then
                         Status = StatusNo.GameOver2
-                    ElseIf 3 < myNose.Stress Then
+                    ElseIf Nose.StressLimit < myNose.Stress Then
                         Status = StatusNo.GameOver3
                     End If
             End Select
@@ -650,7 +650,7 @@ Partial Public Class FormMain
             If .Status = PollenFloat.StatusNo.Float Then
                 ' The net is tested before the nose, so pollen within reach of both is caught, not
                 ' absorbed.
-                If MathEx.GetDistance_P2P(.Locate.X, .Locate.Y, myMHT.myNet.Locate.X, myMHT.myNet.Locate.Y) <= 16 Then
+                If MathEx.GetDistance_P2P(.Locate.X, .Locate.Y, myMHT.myNet.Locate.X, myMHT.myNet.Locate.Y) <= Net.Radius Then
                     myMHT.myNet.CatchedPollen(.Locate)         '花粉塊にする
                     myPollen.RemoveAt(Index)                '花粉は卒業
                     Beep()
@@ -702,8 +702,8 @@ Partial Public Class FormMain
                 ' shake. Only the net and arms 1 and 2 are tested, not arm 0.
                 If Not myTree(I).Tremor Then
                     If (MathEx.GetDistance_P2P(myTree(I).Locate.X, myTree(I).Locate.Y, myMHT.myNet.Locate.X, myMHT.myNet.Locate.Y) <= 50) OrElse _
-                        (MathEx.GetDistance_P2LL(myTree(I).Locate.X, myTree(I).Locate.Y, CInt(myMHT.myArm(2).Anchor.X), CInt(myMHT.myArm(2).Anchor.Y), CInt(myMHT.myArm(2).Cap.X), CInt(myMHT.myArm(2).Cap.Y), False) <= myMHT.myArm(2).HalfWidth + 32) OrElse _
-                        (MathEx.GetDistance_P2LL(myTree(I).Locate.X, myTree(I).Locate.Y, CInt(myMHT.myArm(1).Anchor.X), CInt(myMHT.myArm(1).Anchor.Y), CInt(myMHT.myArm(1).Cap.X), CInt(myMHT.myArm(1).Cap.Y), False) <= myMHT.myArm(1).HalfWidth + 32) Then
+                        (MathEx.GetDistance_P2LL(myTree(I).Locate.X, myTree(I).Locate.Y, CInt(myMHT.myArm(2).Anchor.X), CInt(myMHT.myArm(2).Anchor.Y), CInt(myMHT.myArm(2).Cap.X), CInt(myMHT.myArm(2).Cap.Y), False) <= myMHT.myArm(2).HalfWidth + Tree.Radius) OrElse _
+                        (MathEx.GetDistance_P2LL(myTree(I).Locate.X, myTree(I).Locate.Y, CInt(myMHT.myArm(1).Anchor.X), CInt(myMHT.myArm(1).Anchor.Y), CInt(myMHT.myArm(1).Cap.X), CInt(myMHT.myArm(1).Cap.Y), False) <= myMHT.myArm(1).HalfWidth + Tree.Radius) Then
                         myTree(I).Tremor = True             '揺れ始める
                         myPollen.Add(New PollenFloat(CType(grpScreen.Center, Point)) With {.Status = PollenFloat.StatusNo.Launch, .Locate = myTree(I).Locate})   '花粉を放つ
                         Beep()
@@ -713,7 +713,7 @@ Partial Public Class FormMain
             ' There is no Tremor check here, so every frame a tree lies within 32 pixels of the
             ' shockwave ring, it releases another pollen.
             If ShockWaveFlag Then
-                If Math.Abs(myTree(I).Distance - myNose.myShockWave.Range) <= 32 Then
+                If Math.Abs(myTree(I).Distance - myNose.myShockWave.Range) <= Tree.Radius Then
                     myTree(I).Tremor = True             '揺れ始める
                     myPollen.Add(New PollenFloat(CType(grpScreen.Center, Point)) With {.Status = PollenFloat.StatusNo.Launch, .Locate = myTree(I).Locate})   '花粉を放つ
                 End If
@@ -726,7 +726,7 @@ Partial Public Class FormMain
             Case StatusNo.GameClear
                 Dim Bonus As Integer = 0
                 For I As Integer = 1 To EcoBonus.GetHigh
-                    Bonus += 50 * I
+                    Bonus += BonusBase * I
                 Next
                 Dim TakingHome As Integer = Price + Bonus                                   '手取り 
                 RankIn = 0

@@ -63,7 +63,7 @@ Public Class Net
             ' Subtracting Center puts the bitmap's centre on Locate.
             .DrawImage(Me.GrpPage.Bmp, Me.Locate - Me.GrpPage.Center)
             If DebagMode = True Then
-                .DrawString(Me.myGenerator.myPollen.Count.ToString, FormMain.Font, Brushes.DarkGray, Me.Locate + New Size(16, 16))
+                .DrawString(Me.myGenerator.myPollen.Count.ToString, FormMain.Font, Brushes.DarkGray, Me.Locate + New Size(Radius, Radius))
             End If
         End With
     End Sub

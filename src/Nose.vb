@@ -317,7 +317,7 @@ Public Class Nose
 
             'デバッグ表示
             If SystemParameter.DebagMode Then
-                .DrawString(_Absorbed.ToString, FormMain.Font, Brushes.DarkGray, Me.Locate + New Size(23, 23))
+                .DrawString(_Absorbed.ToString, FormMain.Font, Brushes.DarkGray, Me.Locate + New Size(Radius, Radius))
             End If
 
             '----------------------------------------------------------------
@@ -329,7 +329,7 @@ Public Class Nose
         ' Y+32 fall outside it. Locate is restored through the setter so the attached parts move
         ' back too.
         Dim SavePoint As Point = Me.Locate
-        Me.Locate = New Point(23, 23)
+        Me.Locate = New Point(Radius, Radius)
 
         Dim GrpPage As New GameCommon.GraphicUnit(47, 47)
         Me.Draw(GrpPage.Grp)

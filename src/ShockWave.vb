@@ -53,7 +53,7 @@ Public Class ShockWave
     _Enabled = False
     _Range = 0
    ElseIf _Range = 0 Then
-    _Range = 23
+    _Range = Nose.Radius
    Else
     _Range += _Speed
    End If
