@@ -102,7 +102,7 @@ Partial Public Class FormMain
     ' ***********************************************************************************
 
     '初期設定
-    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub FormMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         'winodws画面調整
         Dim NeedSize As New Size(FieldRadius * 2 + 1, FieldRadius * 2 + 1)
         ' picScreen fills the client area beside the title bar, so growing the form by the
@@ -139,7 +139,7 @@ Partial Public Class FormMain
         DataLoad()
     End Sub
 
-    Private Sub Form1_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Private Sub FormMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Status = StatusNo.Title
         UnActive = False
         Pause = False
@@ -184,8 +184,8 @@ Partial Public Class FormMain
         End If
     End Sub
 
-    'Form1_KeyUp
-    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    'FormMain_KeyUp
+    Private Sub FormMain_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         ' While the window is closing, only Esc is taken (it cancels the close).
         If Status = StatusNo.Quit AndAlso e.KeyCode <> Keys.Escape Then Exit Sub
         Select Case e.KeyCode

@@ -32,7 +32,7 @@ Public Class Net
     End Sub
 #End Region
 #Region "Property"
-    ''' <summary>Net.Locate : 將釣竿換算位置</summary>
+    ''' <summary>Net.Locate : the net's place past the tip of the arm</summary>
     Public Property Locate() As Point
         Get
             Return Me._Locate

@@ -249,10 +249,10 @@ Public Class SoundMIDI
         Sheet.Clear()
 
         ' Thirty steps rising one semitone each, notes 60 to 89.
-        For octave As Byte = 0 To 29
+        For Semitone As Byte = 0 To 29
             Dim enq As NoteParameter = Nothing
             enq.Volume = 127
-            enq.Note = DoReMi_O3.C + octave
+            enq.Note = DoReMi_O3.C + Semitone
             Sheet.Enqueue(enq)
         Next
 

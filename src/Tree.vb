@@ -23,7 +23,7 @@ Public Class Tree
 
 #Region " Method Function Sub Draw.. "
     Public Sub New()
-        ' 초기 그래픽 구성
+        ' Builds the graphics once
         MakeGraphic()
     End Sub
     ''' <summary>
@@ -53,19 +53,19 @@ Public Class Tree
         End With
 
         Dim Stepper As Integer
-        Dim Twister As Integer
+        Dim LeafRadius As Integer
         Dim Hatcher As Drawing2D.HatchBrush
         ' Alpha 128 on both hatch colors lets the lower leaf layers show through the upper
         ' ones.
         Hatcher = New HatchBrush(HatchStyle.LargeConfetti, Color.FromArgb(128, Color.LawnGreen), Color.FromArgb(128, Color.ForestGreen))
         For Stepper = PageIndex.LeafBottom To PageIndex.LeafTop
             ' Leaf Angled Circle
-            Twister = Radius - (10 * (Stepper - 1))
+            LeafRadius = Radius - (10 * (Stepper - 1))
             GrpPage(Stepper) = New GraphicUnit(65, 65)
 
             With GrpPage(Stepper).Grp
                 Dim CircleRect As Rectangle
-                CircleRect = convCircle(GrpPage(Stepper).Center.Width, GrpPage(Stepper).Center.Height, Twister, 1)
+                CircleRect = convCircle(GrpPage(Stepper).Center.Width, GrpPage(Stepper).Center.Height, LeafRadius, 1)
                 .FillEllipse(Hatcher, CircleRect)
                 .DrawEllipse(Pens.LawnGreen, CircleRect)
             End With
@@ -141,18 +141,18 @@ Public Class Tree
     End Sub
 
     Public Sub CopyClipboard()
-        Dim Fetching As GraphicUnit
-        Fetching = New GraphicUnit(65, 65)
+        Dim CopyPage As GraphicUnit
+        CopyPage = New GraphicUnit(65, 65)
 
         ' Stacks all layers at rest in the same order as Draw, ignoring any shake.
         For Count As Byte = 0 To PageIndex.LeafTop
-            Fetching.Grp.DrawImage(GrpPage(Count).Bmp, 0, 0)
+            CopyPage.Grp.DrawImage(GrpPage(Count).Bmp, 0, 0)
         Next
-        If Not (Fetching.Bmp Is Nothing) Then
+        If Not (CopyPage.Bmp Is Nothing) Then
             ' Clipboard.SetImage needs an STA thread.
-            Windows.Forms.Clipboard.SetImage(Fetching.Bmp)
+            Windows.Forms.Clipboard.SetImage(CopyPage.Bmp)
         End If
-        Fetching = Nothing
+        CopyPage = Nothing
     End Sub
 #End Region
 

@@ -10,7 +10,7 @@ Public Class Jobs
     End Function
 
     Private Sub Key(ByVal Code As Keys)
-        CallForm("Form1_KeyUp", Main(), New KeyEventArgs(Code))
+        CallForm("FormMain_KeyUp", Main(), New KeyEventArgs(Code))
     End Sub
 
     Private Sub Click(ByVal Button As MouseButtons)

@@ -2,7 +2,7 @@ Imports System.Drawing.Imaging
 Namespace GameCommon
 ''' <summary>Make Bitmap and Graphic.</summary>
 Partial Public Class GraphicUnit
-    ''' <summary>Graphic 關聯.</summary>
+    ''' <summary>Bitmap that Grp draws on.</summary>
     Public Bmp As Bitmap
     ''' <summary>Real Graphic.</summary>
     Public Grp As Graphics
