@@ -11,14 +11,14 @@ Public Class Net
     Private Sub MakeGraphic()
         ' The bitmap side is (16 + 2) * 2 + 1 = 37, an odd size so that there is a single centre
         ' pixel.
-        Dim myPictureRadius As Byte = (Me.Radius + Me.FrameWidth) * 2 + 1
-        GrpPage = New GameCommon.GraphicUnit(myPictureRadius, myPictureRadius)
+        Dim myPictureSide As Byte = (Radius + FrameWidth) * 2 + 1
+        GrpPage = New GameCommon.GraphicUnit(myPictureSide, myPictureSide)
         With GrpPage
             ' Width and height minus 1 keep the outer ellipse's stroke inside the bitmap.
             Dim Rect As Rectangle = New Rectangle(0, 0, .Bmp.Width - 1, .Bmp.Height - 1)
             Dim InfMin As Rectangle = Rect
             ' The hatched mesh fills only the inner disc, inside the frame.
-            InfMin.Inflate(-Me.FrameWidth, -Me.FrameWidth)
+            InfMin.Inflate(-FrameWidth, -FrameWidth)
             Dim myBrush As New Drawing2D.HatchBrush(Drawing2D.HatchStyle.OutlinedDiamond, Color.GhostWhite, Color.Transparent)
             .Grp.FillEllipse(myBrush, InfMin)
             Dim myGrphPath As New Drawing2D.GraphicsPath
