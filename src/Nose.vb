@@ -331,7 +331,7 @@ Public Class Nose
         Dim SavePoint As Point = Me.Locate
         Me.Locate = New Point(Radius, Radius)
 
-        Dim GrpPage As New GameCommon.GraphicUnit(47, 47)
+        Dim GrpPage As New GameCommon.GraphicUnit(Radius * 2 + 1, Radius * 2 + 1)
         Me.Draw(GrpPage.Grp)
         Clipboard.SetImage(GrpPage.Bmp)
 
